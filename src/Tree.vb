@@ -366,10 +366,12 @@ Public Class Tree
         '' reading the XML and storing each HTML node content in the array
         XmlNode_Passed_Id = XmlDocumentTree.DocumentElement().ChildNodes(0)
         NodeList = XmlDocumentTree.DocumentElement().ChildNodes(0).ChildNodes
-        ArrayContent(IndexArrayContent) = vbCrLf & _
-                                          "<!--   ASP TreeView component   http://www.component-vendor.example   -->" & vbCrLf & _
-                                          "" & vbCrLf
-        IndexArrayContent = IndexArrayContent + 1
+        If Not NodeSubTree Then
+            ArrayContent(IndexArrayContent) = vbCrLf & _
+                                              "<!--   ASP TreeView component   http://www.component-vendor.example   -->" & vbCrLf & _
+                                              "" & vbCrLf
+            IndexArrayContent = IndexArrayContent + 1
+        End If
 
         '' Configure and add to array: Style, DIV, TABLE definition strings
         Dim ArrayDefineStyle(4) As String

@@ -79,6 +79,7 @@ Public Class TreeTests
         subTree.NodeSubTree = True
         subTree.SelectedNode_Id = "c"
         Dim html = subTree.HTML()
+        Assert.StartsWith("<div id=""divTree""", html)
         Assert.DoesNotContain("<SCRIPT", html)
         Assert.DoesNotContain("<LINK", html)
     End Sub
