@@ -6,6 +6,7 @@ Imports System.Text
 Module Program
 
     Private Const Address As String = "http://127.0.0.1:8080/"
+    Private ReadOnly ContentTypes As New Dictionary(Of String, String) From {{".gif", "image/gif"}, {".css", "text/css"}, {".js", "text/javascript"}}
 
     Sub Main()
         Dim listener As New HttpListener()
@@ -20,7 +21,7 @@ Module Program
     End Sub
 
     Private Sub Serve(urlPath As String, response As HttpListenerResponse)
-        Dim file = Path.Combine(AppContext.BaseDirectory, urlPath.TrimStart("/"c))
+        Dim filePath = Path.Combine(AppContext.BaseDirectory, urlPath.TrimStart("/"c))
         If urlPath = "/" Then
             ' no DOCTYPE: the tree's script and colours are written for quirks mode
             Send(response, "text/html; charset=utf-8", Encoding.UTF8.GetBytes(
@@ -28,9 +29,8 @@ Module Program
                  PageTree().HTML() & "</body></html>"))
         ElseIf urlPath = "/subtree" Then
             Send(response, "text/html; charset=utf-8", Encoding.UTF8.GetBytes(SubTree().HTML()))
-        ElseIf (urlPath.StartsWith("/tree/") OrElse urlPath = "/stubs/ActiveXObject.js") AndAlso IO.File.Exists(file) Then
-            Dim types As New Dictionary(Of String, String) From {{".gif", "image/gif"}, {".css", "text/css"}, {".js", "text/javascript"}}
-            Send(response, types(Path.GetExtension(file)), IO.File.ReadAllBytes(file))
+        ElseIf (urlPath.StartsWith("/tree/") OrElse urlPath = "/stubs/ActiveXObject.js") AndAlso File.Exists(filePath) Then
+            Send(response, ContentTypes(Path.GetExtension(filePath)), File.ReadAllBytes(filePath))
         Else
             response.StatusCode = 404
         End If
