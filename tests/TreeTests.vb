@@ -72,13 +72,14 @@ Public Class TreeTests
     Public Sub Job5_UrlNodeRendersClosedAndSubTreeIsABareFragment()
         Dim t As New Tree()
         t.Add("root", "u", "Remote", True, "folder.gif", "/subtree")
-        Assert.Contains("src='/tree/treeStyle_Explorer/plusik.gif' onclick=""ob_wk(this, '/subtree')""></td>", t.HTML())
-        Assert.Contains("style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table>", t.HTML())
+        Dim html = t.HTML()
+        Assert.Contains("src='/tree/treeStyle_Explorer/plusik.gif' onclick=""ob_wk(this, '/subtree')""></td>", html)
+        Assert.Contains("style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table>", html)
 
         Dim subTree = Sample()
         subTree.NodeSubTree = True
         subTree.SelectedNode_Id = "c"
-        Dim html = subTree.HTML()
+        html = subTree.HTML()
         Assert.StartsWith("<div id=""divTree""", html)
         Assert.DoesNotContain("<SCRIPT", html)
         Assert.DoesNotContain("<LINK", html)
