@@ -192,7 +192,7 @@ Public Class Tree
         If IsDBNull(PathFile) Or PathFile = "" Then Exit Sub
         Dim bResult As Boolean
         bResult = XmlDocumentTree.Load(PathFile)
-        IndexArrayContent = 10000
+        IndexArrayContent = XmlDocumentTree.GetElementsByTagName("*").Count
     End Sub
 
     Public Function XML_WriteToString() As String
@@ -202,7 +202,7 @@ Public Class Tree
     Public Sub XML_LoadFromString(ByVal strXML)
         If IsDBNull(strXML) Or strXML = "" Then Exit Sub
         XmlDocumentTree.LoadXml(strXML)
-        IndexArrayContent = 10000
+        IndexArrayContent = XmlDocumentTree.GetElementsByTagName("*").Count
     End Sub
 
     Public Function HTML() As String
@@ -218,22 +218,24 @@ Public Class Tree
         IndexArrayContent = 0
 
         '' do some styling adjustments
+        Dim Style_Width_ScrollWider As String = "", Style_Width As String = "", Style_Height As String = ""
+        Dim Style_BackgroundImage As String = "", Style_BackgroundColor As String = ""
         If Width_ScrollWider <> "" Then
-            Width_ScrollWider = " style=""width:" & Width_ScrollWider & ";"""
+            Style_Width_ScrollWider = " style=""width:" & Width_ScrollWider & ";"""
         End If
         If Width = "" Then
-            Width_ScrollWider = ""
+            Style_Width_ScrollWider = ""
         Else
-            Width = "width:" & Width & "; "
+            Style_Width = "width:" & Width & "; "
         End If
         If Height <> "" Then
-            Height = "height:" & Height & "; "
+            Style_Height = "height:" & Height & "; "
         End If
         If BackgroundImage <> "" Then
-            BackgroundImage = "background-image: url('" & BackgroundImage & "'); "
+            Style_BackgroundImage = "background-image: url('" & BackgroundImage & "'); "
         End If
         If BackgroundColor <> "" Then
-            BackgroundColor = "background:" & BackgroundColor & "; "
+            Style_BackgroundColor = "background:" & BackgroundColor & "; "
         End If
 
         If SelectedNode_Enable Then
@@ -376,11 +378,11 @@ Public Class Tree
         '' Configure and add to array: Style, DIV, TABLE definition strings
         Dim ArrayDefineStyle(4) As String
         ArrayDefineStyle(0) = "<div id=""divTree"" name=""divTree"" style="""
-        ArrayDefineStyle(1) = BackgroundColor
-        ArrayDefineStyle(2) = BackgroundImage
-        ArrayDefineStyle(3) = Width
-        ArrayDefineStyle(4) = Height
-        ArrayContent(IndexArrayContent) = String.Concat(ArrayDefineStyle) & "overflow:auto;""><div" & Width_ScrollWider & _
+        ArrayDefineStyle(1) = Style_BackgroundColor
+        ArrayDefineStyle(2) = Style_BackgroundImage
+        ArrayDefineStyle(3) = Style_Width
+        ArrayDefineStyle(4) = Style_Height
+        ArrayContent(IndexArrayContent) = String.Concat(ArrayDefineStyle) & "overflow:auto;""><div" & Style_Width_ScrollWider & _
                                           "><table cellspacing=0 cellpadding=0 border=0 style=""display:block;"">"
         IndexArrayContent = IndexArrayContent + 1
 
