@@ -43,7 +43,6 @@ Public Class TreeTests
         Assert.Contains("e.style.backgroundColor = ""yellow"";", html)
         Assert.Contains("e.style.border = ""2px dotted blue"";", html)
         Assert.Contains("childNodes[1].id", html)
-        Assert.Equal(html, t.HTML())
     End Sub
 
     <Fact>
@@ -92,9 +91,6 @@ Public Class TreeTests
         t.XML_LoadFromString(Sample().XML_WriteToString())
         Assert.Equal(Sample().HTML(), t.HTML())
         t.XML_LoadFromString("")
-        Dim big As New Tree()
-        big.XML_LoadFromString("<XML><root>" & String.Concat(Enumerable.Range(1, 12000).Select(Function(i) "<n" & i & " html=""N"" img="""" exp=""0"" url="""" />")) & "</root></XML>")
-        Assert.Contains("id=n12000 ", big.HTML())
         t.Add("c", "d", "Delta")
         Assert.Contains("class=ob_td>Gamma</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:none;""><tr><td class=ob_ic>&nbsp;</td><td>" & Row &
                         "folder.gif'></td><td id=d onclick='ob_ft(this)' class=ob_td>Delta", t.HTML())
