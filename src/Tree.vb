@@ -190,8 +190,7 @@ Public Class Tree
 
     Public Sub XML_LoadFromFile(ByVal PathFile)
         If IsDBNull(PathFile) Or PathFile = "" Then Exit Sub
-        Dim bResult As Boolean
-        bResult = XmlDocumentTree.Load(PathFile)
+        XmlDocumentTree.Load(PathFile)
         IndexArrayContent = XmlDocumentTree.GetElementsByTagName("*").Count
     End Sub
 
@@ -208,13 +207,9 @@ Public Class Tree
     Public Function HTML() As String
 
         Dim NodeList As XmlNodeList
-        Dim NodeList_Parent As XmlNodeList
-        Dim NodeList_Child As XmlNodeList
-        Dim NodeList_Selected As XmlNodeList
         Dim i As Integer
 
-        Dim IterationCount As Long = IndexArrayContent * 2 + 30
-        ReDim ArrayContent(IterationCount)
+        ReDim ArrayContent(IndexArrayContent * 2 + 30)
         IndexArrayContent = 0
 
         '' do some styling adjustments
@@ -403,9 +398,6 @@ Public Class Tree
         End If
 
         If Not NodeList Is Nothing Then NodeList = Nothing
-        If Not NodeList_Parent Is Nothing Then NodeList_Parent = Nothing
-        If Not NodeList_Child Is Nothing Then NodeList_Child = Nothing
-        If Not NodeList_Selected Is Nothing Then NodeList_Selected = Nothing
 
         ArrayContent(IndexArrayContent) = vbCrLf & _
                                           "<!--   ASP TreeView component   http://www.component-vendor.example   -->" & vbCrLf & _
