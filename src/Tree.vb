@@ -74,8 +74,8 @@ Public Class Tree
         Dim NodeList As XmlNodeList
         Dim iLoop As Integer
         Dim NodeHTML As String
-        Dim Images_Path_Concat As String
-        Dim ChildrenCustomImagePath As String
+        Dim ImgSrc As String
+        Dim ExpandImage As String
         Dim ShowChildren As String
         Dim sURL As String
         Dim idAttrib As String
@@ -86,26 +86,26 @@ Public Class Tree
 
             '' node details: html, expanded, icon, url
             NodeHTML = XmlNode_Parent.Attributes(0).Value
-            ChildrenCustomImagePath = XmlNode_Parent.Attributes(2).Value
-            Images_Path_Concat = XmlNode_Parent.Attributes(1).Value
+            ExpandImage = XmlNode_Parent.Attributes(2).Value
+            ImgSrc = XmlNode_Parent.Attributes(1).Value
             sURL = XmlNode_Parent.Attributes(3).Value
-            If Images_Path_Concat = "" Or IsDBNull(Images_Path_Concat) Then
-                Images_Path_Concat = "folder.gif"
+            If ImgSrc = "" Or IsDBNull(ImgSrc) Then
+                ImgSrc = "folder.gif"
             End If
 
             idAttrib = "id=" & XmlNode_Parent.Name & " "
-            If ChildrenCustomImagePath = "1" Then
-                ChildrenCustomImagePath = "minus"
+            If ExpandImage = "1" Then
+                ExpandImage = "minus"
                 ShowChildren = "block"
             Else
-                ChildrenCustomImagePath = "plusik"
+                ExpandImage = "plusik"
                 ShowChildren = "none"
             End If
 
             NodeList = XmlNode_Parent.ChildNodes
 
             If ShowIcons Then
-                Img = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & Images_Path_Concat & "'></td>"
+                Img = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & ImgSrc & "'></td>"
             Else
                 Img = ""
             End If
@@ -113,7 +113,7 @@ Public Class Tree
             If NodeList.Count > 0 Then
 
                 '' node with children
-                ArrayContent(IndexArrayContent) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/" & ChildrenCustomImagePath & _
+                ArrayContent(IndexArrayContent) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/" & ExpandImage & _
                                                   ".gif' onclick=""ob_wk(this, '')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & _
                                                   Img & "<td " & idAttrib & SelectAttrib & "class=ob_td>" & NodeHTML & _
                                                   "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:" & ShowChildren & ";"">"
@@ -144,7 +144,7 @@ Public Class Tree
 
                 '' node whose children are loaded on demand
                 If ShowIcons Then
-                    Img = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & Images_Path_Concat & "'></td>"
+                    Img = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & ImgSrc & "'></td>"
                 Else
                     Img = ""
                 End If
